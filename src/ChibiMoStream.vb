@@ -62,6 +62,9 @@ Public Class ChibiMoStream
 			' 128x64.
 			g.DrawImage(_bmp, New Rectangle(New Point(0, 0), bmp.Size), New Rectangle(offset, _bmp.Size), GraphicsUnit.Pixel)
 			g.Dispose()
+			' Mono's libgdiplus keeps what Graphics drew in a separate surface, on which RotateFlip loses
+			' its flip-only types (RotateNoneFlipX, Rotate180FlipX); a clone holds the drawn pixels.
+			bmp = bmp.Clone()
 			bmp.RotateFlip(rotate)
 			Dim db As New DataBlock
 			For y As Integer = 0 To 7
