@@ -44,12 +44,13 @@ Public Class frmCaptureTests
 		For Each form As Form In m_forms
 			Dim capture As frmCapture = TryCast(form, frmCapture)
 			If capture IsNot Nothing Then
-				privateField(capture, "m_chibi").SetValue(capture, New ChibiMoStream(Stream.Null))
-				CType(privateField(capture, "_m_refreshTimer").GetValue(capture), Timers.Timer).Stop()
+				privateField("m_chibi").SetValue(capture, New ChibiMoStream(Stream.Null))
+				CType(privateField("_m_refreshTimer").GetValue(capture), Timers.Timer).Stop()
 			End If
 			form.Close()
 		Next
-		Thread.Sleep(300)
+		Dim settled As DateTime = DateTime.Now.AddMilliseconds(300)
+		waitFor(Function() DateTime.Now > settled)
 	End Sub
 
 	Public Shared Function waitFor(ByVal condition As Func(Of Boolean)) As Boolean
@@ -61,7 +62,7 @@ Public Class frmCaptureTests
 		Loop
 		Return True
 	End Function
-	Private Shared Function privateField(ByVal form As frmCapture, ByVal name As String) As FieldInfo
+	Private Shared Function privateField(ByVal name As String) As FieldInfo
 		Return GetType(frmCapture).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance)
 	End Function
 	Private Shared Sub xdotool(ByVal arguments As String)
@@ -69,7 +70,7 @@ Public Class frmCaptureTests
 		Assert.True(waitFor(Function() tool.HasExited), "xdotool " & arguments)
 	End Sub
 	Private Function startForm(ByVal conf As config) As frmCapture
-		XmlText.WriteXmlFile(conf, Here & "ChibiMoCapConf.xml")
+		If conf IsNot Nothing Then XmlText.WriteXmlFile(conf, Here & "ChibiMoCapConf.xml")
 		Dim form As New frmCapture
 		m_forms.Add(form)
 		form.Show()
@@ -136,7 +137,8 @@ Public Class frmCaptureTests
 
 	<Fact>
 	Public Sub StartReadsTheEditedSettingsOpensThePortClearsTheDisplayAndRuns()
-		' The stand-in's screen is darkened first, so that the program's clearing shows.
+		' The stand-in's screen is darkened first, and no frame comes within the test's minute, so
+		' that the program's clearing shows.
 		Using port As New FileStream(m_display.Port, FileMode.Open, FileAccess.Write)
 			For address As Integer = 0 To 127
 				port.Write({CByte(address), 255, 255, 255, 255, 255, 255, 255, 255}, 0, 9)
@@ -145,25 +147,23 @@ Public Class frmCaptureTests
 		waitScreen(Function(x, y) True)
 		File.WriteAllText(Here & "ChibiMoCapConf.xml", "<?xml version=""1.0"" encoding=""utf-8""?>" & vbLf & "<config>" &
 			"<SerialPort>" & m_display.Port & "</SerialPort><SerialBaudRate>9600</SerialBaudRate>" &
-			"<RefreshInterval>50</RefreshInterval><ChibiRotate>Rotate180FlipX</ChibiRotate><ChibiBitTurn>false</ChibiBitTurn>" &
+			"<RefreshInterval>60000</RefreshInterval><ChibiRotate>Rotate180FlipX</ChibiRotate><ChibiBitTurn>false</ChibiBitTurn>" &
 			"<ChibiBleach>100</ChibiBleach><Multiple>1.5</Multiple></config>")
-		Dim form As New frmCapture
-		m_forms.Add(form)
-		form.Show()
+		Dim form As frmCapture = startForm(Nothing)
 		Assert.Equal(New Size(202, 106), form.Size)
 		Assert.Equal(New Rectangle(5, 5, 192, 96), form.PictureBox1.Bounds)
 		Assert.True(form.NotifyIcon1.Visible)
 		Assert.Same(form.ContextMenuStrip, form.NotifyIcon1.ContextMenuStrip)
-		Dim serial As IO.Ports.SerialPort = privateField(form, "m_serial").GetValue(form)
+		Dim serial As IO.Ports.SerialPort = privateField("m_serial").GetValue(form)
 		Assert.True(serial.IsOpen)
 		Assert.Equal(m_display.Port, serial.PortName)
 		Assert.Equal(9600, serial.BaudRate)
-		Dim chibi As ChibiMoStream = privateField(form, "m_chibi").GetValue(form)
+		Dim chibi As ChibiMoStream = privateField("m_chibi").GetValue(form)
 		Assert.Equal(RotateFlipType.Rotate180FlipX, chibi.Rotate)
 		Assert.Equal(100, chibi.Bleach)
-		Dim timer As Timers.Timer = privateField(form, "_m_refreshTimer").GetValue(form)
+		Dim timer As Timers.Timer = privateField("_m_refreshTimer").GetValue(form)
 		Assert.True(timer.Enabled)
-		Assert.Equal(50.0, timer.Interval)
+		Assert.Equal(60000.0, timer.Interval)
 		waitScreen(Function(x, y) False)
 	End Sub
 
@@ -178,11 +178,11 @@ Public Class frmCaptureTests
 	Public Sub DraggingMovesTheWindowAndTheCopiedArea()
 		Dim form As frmCapture = startForm(New config With {.SerialPort = m_display.Port})
 		form.Location = New Point(100, 300)
-		showPicture(New Point(305, 305))
+		showPicture(New Point(305, 355))
 		' The window copies itself, Magenta, until it is dragged under the picture.
 		waitScreen(Function(x, y) False)
-		xdotool("mousemove 150 330 sleep 0.3 mousedown 1 sleep 0.3 mousemove 250 330 sleep 0.3 mousemove 350 330 sleep 0.3 mouseup 1 sleep 0.3")
-		Assert.Equal(New Point(300, 300), form.Location)
+		xdotool("mousemove 150 330 sleep 0.3 mousedown 1 sleep 0.3 mousemove 250 355 sleep 0.3 mousemove 350 380 sleep 0.3 mouseup 1 sleep 0.3")
+		Assert.Equal(New Point(300, 350), form.Location)
 		waitScreen(quarter(False, False))
 	End Sub
 
@@ -226,7 +226,7 @@ Public Class frmCaptureTests
 	<Fact>
 	Public Sub CloseEndsTheProgram()
 		Dim program As Process = startProgram(New config With {.SerialPort = m_display.Port})
-		xdotool("search --sync --onlyvisible --name ^frmCapture$ mousemove --window %1 2 2 click 3 sleep 0.5 key Up sleep 0.3 key Return")
+		xdotool("search --sync --onlyvisible --name ^frmCapture$ windowfocus --sync %1 mousemove --window %1 2 2 click 3 sleep 0.5 key Up sleep 0.3 key Return")
 		Assert.True(program.WaitForExit(15000))
 		Assert.Equal(0, program.ExitCode)
 	End Sub
