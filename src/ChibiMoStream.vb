@@ -64,7 +64,9 @@ Public Class ChibiMoStream
 			g.Dispose()
 			' Mono's libgdiplus keeps what Graphics drew in a separate surface, on which RotateFlip loses
 			' its flip-only types (RotateNoneFlipX, Rotate180FlipX); a clone holds the drawn pixels.
-			bmp = bmp.Clone()
+			Dim drawn As Bitmap = bmp
+			bmp = drawn.Clone()
+			drawn.Dispose()
 			bmp.RotateFlip(rotate)
 			Dim db As New DataBlock
 			For y As Integer = 0 To 7
@@ -86,6 +88,7 @@ Public Class ChibiMoStream
 					ba.CopyTo(db.Blocks(x, y).Data, 0)
 				Next
 			Next
+			bmp.Dispose()
 			Return db
 		End Function
 	End Class

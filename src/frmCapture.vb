@@ -64,7 +64,7 @@ Public Class frmCapture
     End Sub
     Private Sub m_refreshTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles m_refreshTimer.Elapsed
         ' Stopped while a frame is captured and sent, so a slow serial write cannot overlap the
-        ' next Elapsed; it is restarted at the end.
+        ' next Elapsed; it is restarted at the end, also when the copy or the write fails.
         m_refreshTimer.Stop()
         Dim size As New Size
         Dim asPoint As New Point
@@ -76,19 +76,21 @@ Public Class frmCapture
 
         Dim img As Image = New Bitmap(size.Width, size.Height)
         targetGraphics = Graphics.FromImage(img)
-        ' Re-applied on every tick so menu changes reach the display on the next frame.
-        m_chibi.Rotate = m_conf.ChibiRotate
-        m_chibi.BitTurn = m_conf.ChibiBitTurn
-        m_chibi.Bleach = m_conf.ChibiBleach
+        Try
+            ' Re-applied on every tick so menu changes reach the display on the next frame.
+            m_chibi.Rotate = m_conf.ChibiRotate
+            m_chibi.BitTurn = m_conf.ChibiBitTurn
+            m_chibi.Bleach = m_conf.ChibiBleach
 
-        ' PictureBox1's Magenta back colour matches TransparencyKey, so the inner area is a hole
-        ' and the screen beneath is copied; the FRAME_POINT offset skips the blue border.
-        targetGraphics.CopyFromScreen(asPoint, New Point(0, 0), size)
-        m_chibi.WriteImage(img)
-
-        img.Dispose()
-        targetGraphics.Dispose()
-        m_refreshTimer.Start()
+            ' PictureBox1's Magenta back colour matches TransparencyKey, so the inner area is a hole
+            ' and the screen beneath is copied; the FRAME_POINT offset skips the blue border.
+            targetGraphics.CopyFromScreen(asPoint, New Point(0, 0), size)
+            m_chibi.WriteImage(img)
+        Finally
+            img.Dispose()
+            targetGraphics.Dispose()
+            m_refreshTimer.Start()
+        End Try
     End Sub
     'ウィンドウ移動
     Private mousePoint As Point

@@ -170,6 +170,12 @@ Public Class frmCaptureTests
 	<Fact>
 	Public Sub MirrorsWhatLiesOverTheInnerArea()
 		Dim form As frmCapture = startForm(New config With {.SerialPort = m_display.Port})
+		' A tick whose serial write fails, here after one block, leaves the next ticks running.
+		Dim chibi As ChibiMoStream = privateField("m_chibi").GetValue(form)
+		Dim failing As New MemoryStream(New Byte(8) {})
+		privateField("m_chibi").SetValue(form, New ChibiMoStream(failing))
+		Assert.True(waitFor(Function() failing.Position = 9))
+		privateField("m_chibi").SetValue(form, chibi)
 		showPicture(form.Location + New Size(5, 5))
 		waitScreen(quarter(False, False))
 	End Sub
