@@ -4,7 +4,7 @@ Imports System.Xml.Serialization
 ''' Carries an object to and from an XML file by XmlSerializer (its public fields).
 ''' </summary>
 Public Class XmlText
-	Public Shared Function ReadXmlFie(ByVal type As Type, ByVal path As String) As Object
+	Public Shared Function ReadXmlFile(ByVal type As Type, ByVal path As String) As Object
 		Using reader As New StreamReader(path)
 			Return New XmlSerializer(type).Deserialize(reader)
 		End Using

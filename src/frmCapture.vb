@@ -21,7 +21,7 @@ Public Class frmCapture
         ' On first run, defaults are written and the program ends so the serial port and baud rate
         ' can be set before it opens the port.
         If My.Computer.FileSystem.FileExists(configXmlPath) Then
-            capConfig = XmlText.ReadXmlFie(GetType(config), configXmlPath)
+            capConfig = XmlText.ReadXmlFile(GetType(config), configXmlPath)
         Else
             XmlText.WriteXmlFile(capConfig, configXmlPath)
             MessageBox.Show("設定ファイルを出力しました。" & vbCrLf & _
