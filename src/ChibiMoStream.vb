@@ -17,8 +17,8 @@ Public Class ChibiMoStream
 		WriteDataBlock(New DataBlock)
 	End Sub
 	Public Sub WriteDataBlock(ByVal db As DataBlock)
-		For y As Integer = 0 To 7
-			For x As Integer = 0 To 15
+		For y As Integer = 0 To DataBlock.BlockHeight - 1
+			For x As Integer = 0 To DataBlock.BlockWidth - 1
 				' The first frame sends all 128 blocks; later ones send only blocks whose 8 bytes,
 				' compared as one 64-bit value, changed.
 				If IsNothing(m_lastBlock) Then
@@ -43,10 +43,10 @@ Public Class ChibiMoStream
 	Public Class DataBlock
 		Public Const BlockWidth = 16
 		Public Const BlockHeight = 8
-		Public Blocks(BlockWidth - 1, 7) As BitBlock
+		Public Blocks(BlockWidth - 1, BlockHeight - 1) As BitBlock
 		Public Sub New()
-			For y As Integer = 0 To 7
-				For x As Integer = 0 To 15
+			For y As Integer = 0 To BlockHeight - 1
+				For x As Integer = 0 To BlockWidth - 1
 					Dim bb As New BitBlock
 					' Addresses run 0 to 127 row by row, e.g. x=3, y=2 gives 35, so they fit in a
 					' byte.
@@ -69,17 +69,17 @@ Public Class ChibiMoStream
 			drawn.Dispose()
 			bmp.RotateFlip(rotate)
 			Dim db As New DataBlock
-			For y As Integer = 0 To 7
-				For x As Integer = 0 To 15
+			For y As Integer = 0 To BlockHeight - 1
+				For x As Integer = 0 To BlockWidth - 1
 					Dim ba As New BitArray(64)
-					For v As Integer = 0 To 7
-						For h As Integer = 0 To 7
-							Dim c As Color = bmp.GetPixel((v + (x * 8)), (h + (y * 8)))
+					For v As Integer = 0 To BitBlock.BlockBit - 1
+						For h As Integer = 0 To BitBlock.BlockBit - 1
+							Dim c As Color = bmp.GetPixel((v + (x * BitBlock.BlockBit)), (h + (y * BitBlock.BlockBit)))
 							Dim bw As Integer = (CInt(c.R) + c.G + c.B) / 3
 
 							' Byte v holds column v, bit h for row h; pixels darker than the
 							' threshold set their bit.
-							ba(v * 8 + h) = (bw < brite)
+							ba(v * BitBlock.BlockBit + h) = (bw < brite)
 						Next
 					Next
 					If bitTurn Then
@@ -95,7 +95,7 @@ Public Class ChibiMoStream
 	Public Class BitBlock
 		Public Const BlockBit = 8
 		Public Address As Byte
-		Public Data(7) As Byte
+		Public Data(BlockBit - 1) As Byte
 		Public ReadOnly Property StreamData() As Byte()
 			Get
 				' Nine bytes: the address, then the eight data bytes.
